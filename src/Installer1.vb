@@ -116,6 +116,7 @@ Public Class Installer1
             Case "EN"
                 strMessage = "Do you want to delete all AdMaster data files stored on this computer?"
         End Select
+        If MsgBox(strMessage, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "") <> MsgBoxResult.Yes Then Exit Sub
 
         Try
             File.Delete(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\AdMaster\db.mdb")

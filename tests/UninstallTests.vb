@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Threading
+Imports System.Windows.Forms
 Imports FolderPermissions
 Imports Xunit
 
@@ -25,6 +27,7 @@ Public Class UninstallTests
     <Fact>
     Public Sub Uninstall_DeletesListedTasksShortcutAndDataFolder()
         File.WriteAllLines(dataFolder & "\UnistallData.txt", {taskNames(0), "No such task", taskNames(1)})
+        Answer("Yes")
 
         Call New Installer1().Uninstall(New Hashtable())
 
@@ -37,12 +40,37 @@ Public Class UninstallTests
 
     <Fact>
     Public Sub Uninstall_WithoutTaskList_KeepsTasksAndRemovesDataFolder()
+        Answer("Yes")
         Call New Installer1().Uninstall(New Hashtable())
 
         For Each task In taskNames
             Assert.True(File.Exists(Path.Combine(tasksFolder, task)))
         Next
         Assert.False(Directory.Exists(dataFolder))
+    End Sub
+
+    <Fact>
+    Public Sub Uninstall_AnsweredNo_KeepsDataFolder()
+        Answer("No")
+
+        Call New Installer1().Uninstall(New Hashtable())
+
+        Assert.False(File.Exists(shortcut))
+        Assert.True(File.Exists(dataFolder & "\db.mdb"))
+    End Sub
+
+    ' Clicks the button of the message box that Uninstall shows next.
+    Private Shared Sub Answer(button As String)
+        Dim answering As New Thread(
+            Sub()
+                Do While Application.OpenForms.Count = 0
+                    Thread.Sleep(100)
+                Loop
+                Dim box As Form = Application.OpenForms(0)
+                box.Invoke(Sub() box.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = button).PerformClick())
+            End Sub)
+        answering.IsBackground = True
+        answering.Start()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
